@@ -48,7 +48,7 @@ Public Class ZoneDial_Licensing
     Friend Function LicenseStatus(ByVal iModule As Short) As String
         Dim strResult As String
         Dim strInputFile As String = System.Reflection.Assembly.GetExecutingAssembly().Location
-        strInputFile = strInputFile.Substring(0, strInputFile.LastIndexOf("\"))
+        strInputFile = strInputFile.Substring(0, strInputFile.LastIndexOf(Path.DirectorySeparatorChar))
 
         'Find License File
 
