@@ -1,6 +1,5 @@
 ' Stand-in for Windows' WMI (System.Management) on Linux: answers the four queries
 ' that ZoneDial_Licensing.GetVolumeSerialNumber asks, from this machine's own files.
-Imports System.IO
 
 Namespace System.Management
 

@@ -1,7 +1,3 @@
-Imports System.IO
-Imports GetLicenseKey
-Imports Xunit
-
 Public Class LicensingTests
     ' Where LicenseStatus opens license.dat: on Linux one file name in the working folder.
     Private Const LicenseFile As String = "c:\\program files\\contoso\\zonedial.net\\license.dat"

@@ -1,8 +1,3 @@
-Imports System.IO
-Imports System.Reflection
-Imports GetLicenseKey
-Imports Xunit
-
 Public Class MainTests
 
     <Fact>
