@@ -19,7 +19,7 @@ Public Class MainTests
 
             Assert.Contains(New FileInfo("License.txt").FullName, form.Controls("TextBox2").Text)
         End Using
-        Application.DoEvents()
+        Application.DoEvents() ' takes the closed window off the display, so DoneEndsTheProgram finds only the program's
     End Sub
 
     <Fact>
@@ -29,7 +29,7 @@ Public Class MainTests
             CType(form.Controls("Button1"), Button).PerformClick()
             Assert.Equal(form.Controls("TextBox1").Text, Clipboard.GetText())
         End Using
-        Application.DoEvents()
+        Application.DoEvents() ' takes the closed window off the display, so DoneEndsTheProgram finds only the program's
     End Sub
 
     <Fact>
