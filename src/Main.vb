@@ -3,8 +3,8 @@ Option Explicit On
 Imports System.IO
 
 Public Class Main
-    Private ReadOnly Key() As Byte = {CByte("&H01"), CByte("&H02"), CByte("&H03"), CByte("&H04"), CByte("&H05"), CByte("&H06"), CByte("&H07"), CByte("&H08"), CByte("&H09"), CByte("&H0A"), CByte("&H0B"), CByte("&H0C"), CByte("&H0D"), CByte("&H0E"), CByte("&H0F"), CByte("&H10"), CByte("&H11"), CByte("&H12"), CByte("&H13"), CByte("&H14"), CByte("&H15"), CByte("&H16"), CByte("&H17"), CByte("&H18")}
-    Private ReadOnly IV() As Byte = {CByte("&H00"), CByte("&H00"), CByte("&H00"), CByte("&H00"), CByte("&H00"), CByte("&H00"), CByte("&H00"), CByte("&H00")}
+    Private ReadOnly Key() As Byte = {&H1, &H2, &H3, &H4, &H5, &H6, &H7, &H8, &H9, &HA, &HB, &HC, &HD, &HE, &HF, &H10, &H11, &H12, &H13, &H14, &H15, &H16, &H17, &H18}
+    Private ReadOnly IV() As Byte = {&H0, &H0, &H0, &H0, &H0, &H0, &H0, &H0}
     Dim DES As New cTripleDES(Key, IV)
     Dim ZDL As New ZoneDial_Licensing
 
