@@ -9,10 +9,9 @@ Public Class Main
     Dim ZDL As New ZoneDial_Licensing
 
     Private Sub Main_Load(sender As System.Object, e As System.EventArgs) Handles MyBase.Load
-        Dim LicenseKeyBoolean As Boolean = False
-        Dim LicenseKeyStreamWriter As New StreamWriter("License.txt", LicenseKeyBoolean)
-        Dim LicenseField1, LicenseField2, LicenseField3 As String
-        Dim DriveSerialNumber As String = ZDL.GetVolumeSerialNumber(LicenseField1, LicenseField2, LicenseField3)
+        Dim LicenseKeyStreamWriter As New StreamWriter("License.txt", False)
+        Dim MotherBoardKey, WindowsKey, MACAddress As String
+        Dim DriveSerialNumber As String = ZDL.GetVolumeSerialNumber(MotherBoardKey, WindowsKey, MACAddress)
         Randomize()
 
 
@@ -39,7 +38,7 @@ Public Class Main
 
         Next
 
-        Dim PlainText As String = First & "," & DriveSerialNumber & "," & LicenseField1 & "," & LicenseField2 & "," & LicenseField3 & "," & Last
+        Dim PlainText As String = First & "," & DriveSerialNumber & "," & MotherBoardKey & "," & WindowsKey & "," & MACAddress & "," & Last
         First = (Chr(CInt(Int(63 * Rnd() + 43))))
         Last = (Chr(CInt(Int(63 * Rnd() + 43))))
         Dim LicenseKey As String = (First) & DES.Encrypt((First) & PlainText & (Last)) & (Last)
