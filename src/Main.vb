@@ -20,7 +20,7 @@ Public Class Main
         Last = ""
         For Counter = 0 To 10
             Dim RandChar As String
-            RandChar = (Chr(CInt(Int(63 * Rnd() + 43))))
+            RandChar = Chr(CInt(Int(63 * Rnd() + 43)))
 
             If RandChar = "," Then
                 RandChar = "A"
@@ -29,7 +29,7 @@ Public Class Main
             End If
             First = First & RandChar
 
-            RandChar = (Chr(CInt(Int(63 * Rnd() + 43))))
+            RandChar = Chr(CInt(Int(63 * Rnd() + 43)))
 
             If RandChar = "," Then
                 RandChar = "B"
@@ -39,9 +39,9 @@ Public Class Main
         Next
 
         Dim PlainText As String = First & "," & DriveSerialNumber & "," & MotherBoardKey & "," & WindowsKey & "," & MACAddress & "," & Last
-        First = (Chr(CInt(Int(63 * Rnd() + 43))))
-        Last = (Chr(CInt(Int(63 * Rnd() + 43))))
-        Dim LicenseKey As String = (First) & DES.Encrypt((First) & PlainText & (Last)) & (Last)
+        First = Chr(CInt(Int(63 * Rnd() + 43)))
+        Last = Chr(CInt(Int(63 * Rnd() + 43)))
+        Dim LicenseKey As String = First & DES.Encrypt(First & PlainText & Last) & Last
 
         LicenseKeyStreamWriter.WriteLine(LicenseKey)
         LicenseKeyStreamWriter.Close()
